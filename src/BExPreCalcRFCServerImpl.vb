@@ -35,7 +35,7 @@ Public Class BExPreCalcRFCServerImpl
     ' Threadsave pool
 
 
-    Private Shared psInstances As New BExInstances()
+    Private Shared psInstances As New BExInstances(cMaxServers)
 #Region "Nested types"
     Public Delegate Sub HostStop(ByVal iInstance As BExPreCalcRFCServerImpl)
     ''' <summary>

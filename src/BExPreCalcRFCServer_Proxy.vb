@@ -11,7 +11,7 @@ Public Class Nco3Support
     ''' <param name="iTableName">Name of RFC structure i.e. tablename as uppercase string.</param>
     ''' <param name="iStructureType">Record type of the RFC structure to fill.</param>
     ''' <param name="cCollectionBase">NCo 3.0 based collection with values and declared type .</param>
-    Friend Shared Sub FillImportSapTable(ByVal iIRfcFunction As SAP.Middleware.Connector.IRfcFunction, _
+    Friend Shared Sub FillImportSapTable(ByVal iIRfcFunction As Global.SAP.Middleware.Connector.IRfcFunction, _
                                          ByVal iTableName As String, _
                                          ByVal iStructureType As System.Type, _
                                          ByVal cCollectionBase As System.Collections.CollectionBase)
@@ -25,7 +25,7 @@ Public Class Nco3Support
             End If
             Exit Sub
         End If
-        Dim cRfcTable As SAP.Middleware.Connector.IRfcTable = iIRfcFunction.GetTable(iTableName)
+        Dim cRfcTable As Global.SAP.Middleware.Connector.IRfcTable = iIRfcFunction.GetTable(iTableName)
         Dim iIndex As Integer
         Dim iPropertyValue As Object
         Dim cSAPRecord As Object = Activator.CreateInstance(iStructureType)
@@ -65,7 +65,7 @@ Public Class Nco3Support
     ''' <param name="iStructureType">IRecord type of the RFC structure to fill.</param>
     ''' <param name="cSAPStructure">NCo 3.0 based class with values and declared type .</param>
     ''' <remarks> Serialized XML stream is filled into special BAPI datatype (e.g. BAPI_XML_TABLE).</remarks>
-    Friend Shared Sub FillImportSapStructure(ByVal iIRfcFunction As SAP.Middleware.Connector.IRfcFunction, _
+    Friend Shared Sub FillImportSapStructure(ByVal iIRfcFunction As Global.SAP.Middleware.Connector.IRfcFunction, _
                                              ByVal iStructureName As String, _
                                              ByVal iStructureType As System.Type, _
                                              ByVal cSAPStructure As Object)
@@ -75,7 +75,7 @@ Public Class Nco3Support
             End If
             Exit Sub
         End If
-        Dim cRfcStructure As SAP.Middleware.Connector.IRfcStructure = iIRfcFunction.GetStructure(iStructureName)
+        Dim cRfcStructure As Global.SAP.Middleware.Connector.IRfcStructure = iIRfcFunction.GetStructure(iStructureName)
 
         Dim iIndex As Integer
         Dim iPropertyValue As Object
@@ -100,9 +100,9 @@ Public Class Nco3Support
     ''' sets eSubrc to 20000. On success, eSubrc is left as passed, so callers must test the result
     ''' for Nothing.
     ''' </summary>
-    Friend Shared Function CreateRfcFunction(ByVal iNCoDestination As SAP.Middleware.Connector.RfcDestination, _
+    Friend Shared Function CreateRfcFunction(ByVal iNCoDestination As Global.SAP.Middleware.Connector.RfcDestination, _
                                              ByVal iAbapFunction As String, _
-                                             Optional ByRef eSubrc As Integer = 0) As SAP.Middleware.Connector.IRfcFunction
+                                             Optional ByRef eSubrc As Integer = 0) As Global.SAP.Middleware.Connector.IRfcFunction
         Try
             Return iNCoDestination.Repository.GetFunctionMetadata(iAbapFunction).CreateFunction
         Catch ex As Exception
@@ -115,7 +115,7 @@ Public Class Nco3Support
     ''' Copies field values from the RFC structure into the matching public properties of
     ''' cSAPStructure, the opposite direction of FillImportSapStructure.
     ''' </summary>
-    Friend Shared Sub FillExportSapStructure(ByVal iIRfcFunction As SAP.Middleware.Connector.IRfcFunction, _
+    Friend Shared Sub FillExportSapStructure(ByVal iIRfcFunction As Global.SAP.Middleware.Connector.IRfcFunction, _
                                              ByVal iStructureName As String, _
                                              ByVal iStructureType As System.Type, _
                                              ByVal cSAPStructure As Object)
@@ -124,7 +124,7 @@ Public Class Nco3Support
             End If
             Exit Sub
         End If
-        Dim cRfcStructure As SAP.Middleware.Connector.IRfcStructure = iIRfcFunction.GetStructure(iStructureName)
+        Dim cRfcStructure As Global.SAP.Middleware.Connector.IRfcStructure = iIRfcFunction.GetStructure(iStructureName)
 
         Dim iIndex As Integer
         Dim cSAPRecord As Object
@@ -152,13 +152,13 @@ Public Class Nco3Support
     ''' Adds one new record per RFC table row to the caller's collection and keeps any entries
     ''' already in it. The collection must be created by the caller.
     ''' </summary>
-    Friend Shared Sub FillExportSapTable(ByVal iIRfcFunction As SAP.Middleware.Connector.IRfcFunction, _
+    Friend Shared Sub FillExportSapTable(ByVal iIRfcFunction As Global.SAP.Middleware.Connector.IRfcFunction, _
                                          ByVal iTableName As String, _
                                          ByVal iStructureType As System.Type, _
                                          ByRef cCollectionBase As System.Collections.CollectionBase)
         ' The table is fetched before the Nothing check, so an unknown table name throws even when
         ' there is no collection to fill.
-        Dim cRfcTable As SAP.Middleware.Connector.IRfcTable = iIRfcFunction.GetTable(iTableName)
+        Dim cRfcTable As Global.SAP.Middleware.Connector.IRfcTable = iIRfcFunction.GetTable(iTableName)
 
         Dim iIndex As Integer
         Dim cPropertyInfoArray As PropertyInfo() = iStructureType.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
@@ -224,7 +224,7 @@ Public Class Nco3Support
         Return iRetVal
     End Function
 
-    Friend Shared Sub FillExportSapTableXML(ByVal iIRfcFunction As SAP.Middleware.Connector.IRfcFunction, _
+    Friend Shared Sub FillExportSapTableXML(ByVal iIRfcFunction As Global.SAP.Middleware.Connector.IRfcFunction, _
                                          ByVal iTableName As String, _
                                          ByVal iTableType As System.Type, _
                                          ByRef cCollectionBase As System.Collections.CollectionBase)
@@ -235,12 +235,12 @@ Public Class Nco3Support
     ''' Returns Nothing when the connector raises an RfcBaseException, for example for an unknown
     ''' parameter name. Other exceptions propagate.
     ''' </summary>
-    Friend Shared Function GetExportParameter(ByVal iIRfcFunction As SAP.Middleware.Connector.IRfcFunction, _
+    Friend Shared Function GetExportParameter(ByVal iIRfcFunction As Global.SAP.Middleware.Connector.IRfcFunction, _
                                                ByVal iName As String) As String
         Dim iRetVal As String = Nothing
         Try
             iRetVal = iIRfcFunction.GetString(iName)
-        Catch ex As SAP.Middleware.Connector.RfcBaseException
+        Catch ex As Global.SAP.Middleware.Connector.RfcBaseException
 
         End Try
         Return iRetVal

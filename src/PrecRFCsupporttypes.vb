@@ -6,7 +6,7 @@ Imports System.Xml.Schema
 ''' Summary description for BExPreCalcSupportTypes
 ''' </summary>
 Public Class RfcServerConfiguration
-    Implements SAP.Middleware.Connector.IServerConfiguration
+    Implements Global.SAP.Middleware.Connector.IServerConfiguration
 
     ''' <summary>
     ''' These fields are set once by the constructor and read on every GetParameters call.
@@ -37,24 +37,24 @@ Public Class RfcServerConfiguration
     ''' The empty body returns False, the Boolean default. This tells the connector that these
     ''' settings never change, so ConfigurationChanged is never used.
     ''' </summary>
-    Public Function ChangeEventsSupported() As Boolean Implements SAP.Middleware.Connector.IServerConfiguration.ChangeEventsSupported
+    Public Function ChangeEventsSupported() As Boolean Implements Global.SAP.Middleware.Connector.IServerConfiguration.ChangeEventsSupported
 
     End Function
 
     ' This event will never be raised, as ChangeEventsSupported() returns false.
-    Public Event ConfigurationChanged As SAP.Middleware.Connector.RfcServerManager.ConfigurationChangeHandler Implements SAP.Middleware.Connector.IServerConfiguration.ConfigurationChanged
+    Public Event ConfigurationChanged As Global.SAP.Middleware.Connector.RfcServerManager.ConfigurationChangeHandler Implements Global.SAP.Middleware.Connector.IServerConfiguration.ConfigurationChanged
 
     ''' <summary>
     ''' destinationName is not used. Every call returns a new parameter set built from the same
     ''' constructor values, and the trace instruction is evaluated again each time.
     ''' </summary>
-    Public Function GetParameters(ByVal destinationName As String) As SAP.Middleware.Connector.RfcConfigParameters Implements SAP.Middleware.Connector.IServerConfiguration.GetParameters
+    Public Function GetParameters(ByVal destinationName As String) As Global.SAP.Middleware.Connector.RfcConfigParameters Implements Global.SAP.Middleware.Connector.IServerConfiguration.GetParameters
 
-        Dim rcfg As SAP.Middleware.Connector.RfcConfigParameters = New SAP.Middleware.Connector.RfcConfigParameters()
-        rcfg.Add(SAP.Middleware.Connector.RfcConfigParameters.Name, lName)
-        rcfg.Add(SAP.Middleware.Connector.RfcConfigParameters.GatewayHost, lGatewayHost)
-        rcfg.Add(SAP.Middleware.Connector.RfcConfigParameters.GatewayService, lGatewayService)
-        rcfg.Add(SAP.Middleware.Connector.RfcConfigParameters.ProgramID, lProgId)
+        Dim rcfg As Global.SAP.Middleware.Connector.RfcConfigParameters = New Global.SAP.Middleware.Connector.RfcConfigParameters()
+        rcfg.Add(Global.SAP.Middleware.Connector.RfcConfigParameters.Name, lName)
+        rcfg.Add(Global.SAP.Middleware.Connector.RfcConfigParameters.GatewayHost, lGatewayHost)
+        rcfg.Add(Global.SAP.Middleware.Connector.RfcConfigParameters.GatewayService, lGatewayService)
+        rcfg.Add(Global.SAP.Middleware.Connector.RfcConfigParameters.ProgramID, lProgId)
 
         'Maximum number of Connector instances that may be connected with this Server at one time.  If the limit is exceeded the Server is rejected. 
         rcfg.Add("MAX_REG_COUNT", "100")
@@ -68,11 +68,11 @@ Public Class RfcServerConfiguration
         ' parameter nor the trace directory is touched, and the connector keeps its defaults. A
         ' level of 3 is passed as the string "3".
         If lNCo3TraceLevel <> 0 Then
-            rcfg.Add(SAP.Middleware.Connector.RfcConfigParameters.Trace, lNCo3TraceLevel.ToString())
+            rcfg.Add(Global.SAP.Middleware.Connector.RfcConfigParameters.Trace, lNCo3TraceLevel.ToString())
             ' RfcTrace.TraceDirectory is shared by the whole process. Setting it here changes
             ' where every connector trace is written, not just this server's, and it stays set
             ' after the call returns.
-            SAP.Middleware.Connector.RfcTrace.TraceDirectory = BExPrecNCo3Trace.BExTempPath
+            Global.SAP.Middleware.Connector.RfcTrace.TraceDirectory = BExPrecNCo3Trace.BExTempPath
 
         End If
 
