@@ -280,7 +280,7 @@ Public Class BExPreCalcRFCServerImpl
             BExTrace.WriteLine(ex)
             lReturnValue.BOOL = cFalse
         End Try
-        CType(iRfcFunction, IRfcDataContainer).SetValue(0, lReturnValue)
+        CType(iRfcFunction, IRfcDataContainer).SetValue(0, lReturnValue.BOOL)
     End Sub
 
     <RfcServerFunctionAttribute(Name:="RS_PREC_GET_CURRENT_LOG")> _

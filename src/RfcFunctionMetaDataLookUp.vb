@@ -222,7 +222,7 @@ Public Class RfcFunctionMetaDataLookUp
                         tableMetaData = New RfcTableMetadata("I_T_WORKBOOKPROPERTIES", structureMetaData)
                         metaData.AddParameter(New RfcParameterMetadata("I_T_WORKBOOKPROPERTIES", tableMetaData, RfcDirection.TABLES, False))
                     Case "RS_PREC_INITIALIZE_LOG"
-                        metaData.AddParameter(New RfcParameterMetadata("E_SUBRC", RfcDataType.INT, RfcDirection.EXPORT, False))
+                        metaData.AddParameter(New RfcParameterMetadata("E_SUBRC", RfcDataType.STRING, RfcDirection.EXPORT, False))
                     Case "RS_PREC_STOP_RFC_SERVER"
                         metaData.AddParameter(New RfcParameterMetadata("IDUMMY", RfcDataType.STRING, RfcDirection.IMPORT, False))
                     Case "RS_PREC_GET_CURRENT_LOG"

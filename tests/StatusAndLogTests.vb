@@ -11,7 +11,9 @@ Public Class StatusAndLogTests
     <Fact>
     Public Sub LogGivesTheLinesTracedSinceTheLastClear()
         BExTrace.WriteLine("before the clear")
-        BExTrace.ClearTraceString()
+        Dim lClear As IRfcFunction = NewFunction("RS_PREC_INITIALIZE_LOG")
+        Handlers.RS_PREC_INITIALIZE_LOG(Nothing, lClear)
+        Assert.Equal("X", lClear.GetString("E_SUBRC"))
         Handlers.RS_PREC_GET_SERVER_STATUS(Nothing, NewFunction("RS_PREC_GET_SERVER_STATUS"))
         Dim lFunction As IRfcFunction = NewFunction("RS_PREC_GET_CURRENT_LOG")
         Handlers.RS_PREC_GET_CURRENT_LOG(Nothing, lFunction)
