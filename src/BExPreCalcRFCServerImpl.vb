@@ -205,10 +205,10 @@ Public Class BExPreCalcRFCServerImpl
             psInstances.Add(sessionid)
             Dim lIsTicketConnectionMode As Boolean
             lIsTicketConnectionMode = IsTicketConnectionMode(E_T_MESSAGE)
-            ' Leaving here skips the copy of E_T_MESSAGE back to the caller at the end, including
+            ' Leaving the Try here still copies E_T_MESSAGE back to the caller at the end, with
             ' the error added by the check.
             If Not lIsTicketConnectionMode Then
-                Exit Sub
+                Exit Try
             End If
             Dim msgText As String = ""
             If lIsTicketConnectionMode Then

@@ -31,6 +31,41 @@ Friend Module Rfc
         Return lValues
     End Function
 
+    ''' <summary>
+    ''' The texts of all messages, each MSGV1 followed by its MSGV2.
+    ''' </summary>
+    Friend Function Messages(ByVal iFunction As IRfcFunction) As String
+        Dim lTable As IRfcTable = iFunction.GetTable("E_T_MESSAGE")
+        Return String.Concat(Column(lTable, "MSGV1").Zip(Column(lTable, "MSGV2"), Function(lV1, lV2) CStr(lV1) & CStr(lV2)))
+    End Function
+
+    Friend Function Launch(ByVal iSessionId As String) As IRfcFunction
+        Dim lFunction As IRfcFunction = NewFunction("RS_PREC_LAUNCH_EXCEL")
+        lFunction.SetValue("SESSIONID", iSessionId)
+        Handlers.RS_PREC_LAUNCH_EXCEL(Nothing, lFunction)
+        Return lFunction
+    End Function
+
+    ''' <summary>
+    ''' Calls the precalculation handler iName for the session with the workbook in rows of 2886
+    ''' bytes, the first iFileSize of them to count, and iTicket as logon ticket.
+    ''' </summary>
+    Friend Function Precalculate(ByVal iName As String, ByVal iSessionId As String, ByVal iWorkbook As Byte(), _
+                                 ByVal iTicket As String, Optional ByVal iFileSize As Integer = 0) As IRfcFunction
+        Dim lFunction As IRfcFunction = NewFunction(iName)
+        lFunction.SetValue("I_SESSIONID", iSessionId)
+        lFunction.SetValue("I_VARIANT", "0000")
+        For lRow As Integer = 0 To (iWorkbook.Length - 1) \ 2886
+            AddRow(lFunction.GetTable("C_T_BIN_FILE"), "WORKBOOKID", "WB1", "LINENUMBER", lRow + 1, "CLUSTD", iWorkbook.Skip(lRow * 2886).Take(2886).ToArray())
+        Next
+        AddRow(lFunction.GetTable("I_T_SERVERPROPERTIES"), "NAME", "TICKET", "VALUE", iTicket)
+        AddRow(lFunction.GetTable("I_T_WORKBOOKPROPERTIES"), "NAME", "FILE_EXTENSION", "VALUE", "xlsx")
+        AddRow(lFunction.GetTable("I_T_WORKBOOKPROPERTIES"), "NAME", "FILE_SIZE", "VALUE", iFileSize.ToString())
+        AddRow(lFunction.GetTable("I_T_VAR"), "VNAM", "0CALMONTH", "SIGN", "I", "OPT", "EQ", "LOW", "202612")
+        CallByName(Handlers, iName, CallType.Method, Nothing, lFunction)
+        Return lFunction
+    End Function
+
     Friend Function Field(ByVal iStructure As IRfcStructure, ByVal iField As String) As Object
         Return iStructure.GetValue(iStructure.Metadata.TryNameToIndex(iField))
     End Function

@@ -24,7 +24,7 @@ Public Class WorkerTests
     End Function
 
     <Fact>
-    Public Sub TheWorkerServesStatusAndLogClearingWritesItsTraceAndEndsOnStop()
+    Public Sub TheWorkerServesStatusLogClearingAndLaunchWritesItsTraceAndEndsOnStop()
         Dim lListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         lListener.Start()
         Dim lPort As Integer = CType(lListener.LocalEndpoint, Net.IPEndPoint).Port
@@ -35,6 +35,8 @@ Public Class WorkerTests
         lStart.UseShellExecute = False
         lStart.EnvironmentVariables("TMPDIR") = lTemp
         lStart.EnvironmentVariables("BEX_NCO3_TRACE") = "1"
+        ' An empty registry: no SAP GUI installation.
+        lStart.EnvironmentVariables("MONO_REGISTRY_PATH") = lTemp
         Using lWorker As Process = Process.Start(lStart)
             Try
                 Dim lState As XElement = CallWorker(lPort, "<RS_PREC_GET_SERVER_STATUS/>").Element("E_S_STATE")
@@ -42,6 +44,9 @@ Public Class WorkerTests
                 Assert.Equal("00", lState.Element("CURRENT_ACTIVITY").Value)
                 Assert.Equal("X", CallWorker(lPort, "<RS_PREC_INITIALIZE_LOG/>").Element("E_SUBRC").Value)
                 Assert.Contains("RS_PREC_INITIALIZE_LOG", IO.File.ReadAllText(IO.Path.Combine(lTemp, "rfc_server.trc")))
+                Dim lLaunch As XElement = CallWorker(lPort, "<RS_PREC_LAUNCH_EXCEL><SESSIONID>S1</SESSIONID></RS_PREC_LAUNCH_EXCEL>")
+                Assert.Contains("You are using old version of SAP GUI. Please upgrade", _
+                    String.Concat(lLaunch.Descendants("item").Select(Function(lItem) lItem.Element("MSGV1").Value & lItem.Element("MSGV2").Value)))
                 Assert.Null(CallWorker(lPort, "<RS_PREC_STOP_RFC_SERVER><IDUMMY>YES</IDUMMY></RS_PREC_STOP_RFC_SERVER>"))
                 Assert.True(lWorker.WaitForExit(10000))
             Finally
