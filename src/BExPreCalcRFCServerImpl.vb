@@ -115,7 +115,7 @@ Public Class BExPreCalcRFCServerImpl
         End If
         ' Splits the bytes into rows of cSizeClustd bytes each. For 6000 bytes, rows 1 and 2 take
         ' 2886 bytes each. Row 3 takes the last 228 bytes, is zero-padded to 2886 and gets CLUSTR
-        ' 227. An empty array leaves the table empty.
+        ' 228. An empty array leaves the table empty.
         While ((index * cSizeClustd) < iBytes.Length)
             lRow = New RSRWBSTORE()
             lRow.LINENUMBER = index + 1
@@ -124,12 +124,12 @@ Public Class BExPreCalcRFCServerImpl
             lRow.OBJVERS = cObjversActive
             ' A row is copied in full only when bytes remain after it. If the length is an exact
             ' multiple, the final row also takes the Else branch, so 5772 bytes end with a row
-            ' whose CLUSTR is 2885.
+            ' whose CLUSTR is 2886.
             If (iBytes.Length - ((index + 1) * cSizeClustd) > 0) Then
                 Buffer.BlockCopy(iBytes, index * cSizeClustd, lRow.CLUSTD, 0, cSizeClustd)
             Else
                 Buffer.BlockCopy(iBytes, index * cSizeClustd, lRow.CLUSTD, 0, iBytes.Length - (index * cSizeClustd))
-                lRow.CLUSTR = CShort(iBytes.Length - (index * cSizeClustd) - 1)
+                lRow.CLUSTR = CShort(iBytes.Length - (index * cSizeClustd))
             End If
             lRow.WORKBOOKID = workbookid
             E_T_BIN.Add(lRow)
