@@ -7,7 +7,6 @@ Public Class BExInstances
     Private Const cIdle As String = "00"
     Private Const cBusy As String = "01"
     Private ReadOnly pMaxInstances As Integer
-    Private ReadOnly pSessionIds As New List(Of String)
     Private ReadOnly pInstances As New List(Of BexExcelPrecDll)
 
     Public Sub New(ByVal iMaxInstances As Integer)
@@ -22,7 +21,6 @@ Public Class BExInstances
             If pInstances.Count >= pMaxInstances Then
                 Throw New InvalidOperationException("No free instance for session " & iSessionId & ".")
             End If
-            pSessionIds.Add(iSessionId)
             pInstances.Add(New BexExcelPrecDll(iSessionId))
         End SyncLock
     End Sub
@@ -33,8 +31,7 @@ Public Class BExInstances
     Public ReadOnly Property Item(ByVal iSessionId As String) As BexExcelPrecDll
         Get
             SyncLock pInstances
-                Dim lIndex As Integer = pSessionIds.IndexOf(iSessionId)
-                Return If(lIndex < 0, Nothing, pInstances(lIndex))
+                Return pInstances.Find(Function(lInstance) String.Equals(lInstance.SessionId, iSessionId))
             End SyncLock
         End Get
     End Property
@@ -45,18 +42,14 @@ Public Class BExInstances
     Public ReadOnly Property Item(ByVal iIndex As Integer) As String
         Get
             SyncLock pInstances
-                Return If(iIndex < pSessionIds.Count, pSessionIds(iIndex), Nothing)
+                Return If(iIndex < pInstances.Count, pInstances(iIndex).SessionId, Nothing)
             End SyncLock
         End Get
     End Property
 
     Public Sub Release(ByVal iSessionId As String)
         SyncLock pInstances
-            Dim lIndex As Integer = pSessionIds.IndexOf(iSessionId)
-            If lIndex >= 0 Then
-                pSessionIds.RemoveAt(lIndex)
-                pInstances.RemoveAt(lIndex)
-            End If
+            pInstances.RemoveAll(Function(lInstance) String.Equals(lInstance.SessionId, iSessionId))
         End SyncLock
     End Sub
 

@@ -6,7 +6,7 @@ Public Class BexExcelPrecDll
     ''' The server property that carries the logon ticket.
     ''' </summary>
     Private Const cTicket As String = "TICKET"
-    Private ReadOnly pSessionId As String
+    Public ReadOnly Property SessionId As String
     Private pExcelApp As Object
     Private pConnected As Boolean
 
@@ -18,7 +18,7 @@ Public Class BexExcelPrecDll
     Public Property Timeout As Integer
 
     Public Sub New(ByVal iSessionId As String)
-        pSessionId = iSessionId
+        _SessionId = iSessionId
     End Sub
 
     Public ReadOnly Property ExcelApp As Object
@@ -60,7 +60,7 @@ Public Class BexExcelPrecDll
     End Function
 
     Public Function FileName() As String
-        Return IO.Path.Combine(IO.Path.GetTempPath(), "BExPrecalc_" & pSessionId & "." & Extension)
+        Return IO.Path.Combine(IO.Path.GetTempPath(), "BExPrecalc_" & SessionId & "." & Extension)
     End Function
 
     ''' <summary>
