@@ -376,10 +376,14 @@ Public Class BExPreCalcRFCServerImpl
                 ' name. This lets only one call at a time set a connection ticket.
                 lsem = New System.Threading.Semaphore(1, 1, cLocker)
                 lsem.WaitOne()
-                BExTrace.WriteLine("Entering the semaphore ")
-                psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES")))
-                BExTrace.WriteLine("Exiting the semaphore ")
-                lsem.Release()
+                Try
+                    BExTrace.WriteLine("Entering the semaphore ")
+                    psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES")))
+                    BExTrace.WriteLine("Exiting the semaphore ")
+                Finally
+                    lsem.Release()
+                    lsem.Close()
+                End Try
             End If
             If (E_T_MESSAGE Is Nothing) Then
                 E_T_MESSAGE = New BICS_PROV_T_MESSAGE
@@ -711,12 +715,16 @@ Public Class BExPreCalcRFCServerImpl
                 Dim lsem As System.Threading.Semaphore
                 lsem = New System.Threading.Semaphore(1, 1, cLocker)
                 lsem.WaitOne()
-                BExTrace.WriteLine("Entering the semaphore ")
+                Try
+                    BExTrace.WriteLine("Entering the semaphore ")
 
-                psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES")))
+                    psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES")))
 
-                BExTrace.WriteLine("Exiting the semaphore ")
-                lsem.Release()
+                    BExTrace.WriteLine("Exiting the semaphore ")
+                Finally
+                    lsem.Release()
+                    lsem.Close()
+                End Try
             End If
             If (E_T_MESSAGE Is Nothing) Then
                 E_T_MESSAGE = New BICS_PROV_T_MESSAGE

@@ -31,12 +31,18 @@ Public Class PrecalculateTests
         Assert.Equal(1, FreeInstances())
     End Sub
 
-    <Fact>
-    Public Sub ASessionNeverLaunchedGivesAnErrorAndNoWorkbook()
-        Dim lFunction As IRfcFunction = Precalculate("RS_PREC_PRECALCULATE", Guid.NewGuid().ToString("N"), New Byte(99) {}, "ticket")
+    <Theory>
+    <InlineData("RS_PREC_PRECALCULATE")>
+    <InlineData("RS_PREC_PRECALCULATE_740")>
+    Public Sub ASessionNeverLaunchedGivesAnErrorAndNoWorkbookAndLeavesTheLogonFree(ByVal iName As String)
+        Dim lFunction As IRfcFunction = Precalculate(iName, Guid.NewGuid().ToString("N"), New Byte(99) {}, "ticket")
         Assert.Contains("E", Column(lFunction.GetTable("E_T_MESSAGE"), "MSGTY"))
         Assert.Equal(0, lFunction.GetTable("C_T_BIN_FILE").RowCount)
         Assert.Equal(1, FreeInstances())
+        ' The next precalculation gets the logon and ends.
+        Dim lSession As String = Guid.NewGuid().ToString("N")
+        Launch(lSession)
+        Assert.True(Task.Run(Function() Precalculate(iName, lSession, New Byte(99) {}, "ticket")).Wait(20000))
     End Sub
 
     <Fact>
