@@ -200,14 +200,15 @@ Public Class BExPreCalcRFCServerImpl
             If E_T_MESSAGE Is Nothing Then
                 E_T_MESSAGE = New BICS_PROV_T_MESSAGE
             End If
-            ' The session enters the pool before the GUI check, so it stays registered even when
-            ' the check fails.
+            ' The session enters the pool before the GUI check and leaves it again when the
+            ' check fails.
             psInstances.Add(sessionid)
             Dim lIsTicketConnectionMode As Boolean
             lIsTicketConnectionMode = IsTicketConnectionMode(E_T_MESSAGE)
             ' Leaving the Try here still copies E_T_MESSAGE back to the caller at the end, with
             ' the error added by the check.
             If Not lIsTicketConnectionMode Then
+                psInstances.Release(sessionid)
                 Exit Try
             End If
             Dim msgText As String = ""

@@ -47,6 +47,7 @@ Public Class WorkerTests
                 Dim lLaunch As XElement = CallWorker(lPort, "<RS_PREC_LAUNCH_EXCEL><SESSIONID>S1</SESSIONID></RS_PREC_LAUNCH_EXCEL>")
                 Assert.Contains("You are using old version of SAP GUI. Please upgrade", _
                     String.Concat(lLaunch.Descendants("item").Select(Function(lItem) lItem.Element("MSGV1").Value & lItem.Element("MSGV2").Value)))
+                Assert.Equal("1", CallWorker(lPort, "<RS_PREC_GET_SERVER_STATUS/>").Element("E_S_STATE").Element("CURRENT_INSTANCES").Value)
                 Assert.Null(CallWorker(lPort, "<RS_PREC_STOP_RFC_SERVER><IDUMMY>YES</IDUMMY></RS_PREC_STOP_RFC_SERVER>"))
                 Assert.True(lWorker.WaitForExit(10000))
             Finally
