@@ -162,7 +162,7 @@ Public Class BExPreCalcRFCServerImpl
     Protected Sub RS_PREC_OPEN_HUB(ByVal I_FILENAME As String, ByRef E_SUBRC As Integer, ByRef I_T_DATA As RSBO_S_CHARLINETable)
         Dim lStreamWriter As StreamWriter
         Dim lLine As RSBO_S_CHARLINE
-        ' Errors are only traced; E_SUBRC stays 0 on every path.
+        ' Errors are traced and set E_SUBRC to 1.
         Try
             ' any other value but 0 means an error
             E_SUBRC = 0
@@ -180,6 +180,7 @@ Public Class BExPreCalcRFCServerImpl
             lStreamWriter.Close()
         Catch ex As Exception
             BExTrace.WriteLine(ex)
+            E_SUBRC = 1
         End Try
     End Sub
 
