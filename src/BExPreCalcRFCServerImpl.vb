@@ -187,13 +187,13 @@ Public Class BExPreCalcRFCServerImpl
     <RfcServerFunctionAttribute(Name:="RS_PREC_LAUNCH_EXCEL")> _
     Public Sub RS_PREC_LAUNCH_EXCEL(ByVal iServerContext As RfcServerContext, ByVal iRfcFunction As IRfcFunction)
         Dim lConnectionSuccess As Boolean
-        Dim gwHost As String = CType(iRfcFunction, IRfcDataContainer).GetString("GWHOST")
-        Dim gwService As String = CType(iRfcFunction, IRfcDataContainer).GetString("GWSERVICE")
-        Dim JobName As String = CType(iRfcFunction, IRfcDataContainer).GetString("JOBNAME")
-        Dim newversion As String = CType(iRfcFunction, IRfcDataContainer).GetString("NEWVERSION")
-        Dim sessionid As String = CType(iRfcFunction, IRfcDataContainer).GetString("SESSIONID")
-        Dim sysno As String = CType(iRfcFunction, IRfcDataContainer).GetString("SYSNO")
-        Dim user As String = CType(iRfcFunction, IRfcDataContainer).GetString("USER")
+        Dim gwHost As String = iRfcFunction.GetString("GWHOST")
+        Dim gwService As String = iRfcFunction.GetString("GWSERVICE")
+        Dim JobName As String = iRfcFunction.GetString("JOBNAME")
+        Dim newversion As String = iRfcFunction.GetString("NEWVERSION")
+        Dim sessionid As String = iRfcFunction.GetString("SESSIONID")
+        Dim sysno As String = iRfcFunction.GetString("SYSNO")
+        Dim user As String = iRfcFunction.GetString("USER")
         Dim E_T_MESSAGE As New BICS_PROV_T_MESSAGE
         Nco3Support.FillExportSapTable(iRfcFunction, "E_T_MESSAGE", GetType(BICS_PROV_MESSAGE), E_T_MESSAGE)
         Try
@@ -282,7 +282,7 @@ Public Class BExPreCalcRFCServerImpl
             BExTrace.WriteLine(ex)
             lReturnValue.BOOL = cFalse
         End Try
-        CType(iRfcFunction, IRfcDataContainer).SetValue(0, lReturnValue.BOOL)
+        iRfcFunction.SetValue(0, lReturnValue.BOOL)
     End Sub
 
     <RfcServerFunctionAttribute(Name:="RS_PREC_GET_CURRENT_LOG")> _
@@ -294,7 +294,7 @@ Public Class BExPreCalcRFCServerImpl
         Catch ex As Exception
             BExTrace.WriteLine(ex)
         End Try
-        CType(iRfcFunction, IRfcDataContainer).SetValue(0, lReturnValue)
+        iRfcFunction.SetValue(0, lReturnValue)
     End Sub
 
     <RfcServerFunctionAttribute(Name:="RS_PREC_STOP_RFC_SERVER")> _
@@ -302,7 +302,7 @@ Public Class BExPreCalcRFCServerImpl
         ByVal iRfcFunction As IRfcFunction)
         ' "YES" ends the process at once, with no release of sessions, spreadsheet processes or
         ' files.
-        If CType(iRfcFunction, IRfcDataContainer).GetString("IDUMMY").Equals("YES") Then
+        If iRfcFunction.GetString("IDUMMY").Equals("YES") Then
             Diagnostics.Process.GetCurrentProcess.Kill()
         Else
             Dim lMessages = New BICS_PROV_T_MESSAGE()
@@ -352,11 +352,11 @@ Public Class BExPreCalcRFCServerImpl
         Dim I_T_VAR As RSR_PREC_T_VAR
         Dim I_T_WORKBOOKPROPERTIES As RRX_T_W3QUERY
 
-        I_JOBNAME = CType(iRfcFunction, IRfcDataContainer).GetString("I_JOBNAME")
-        I_REQUESTEDTYPE = CType(iRfcFunction, IRfcDataContainer).GetString("I_REQUESTEDTYPE")
-        I_SESSIONID = CType(iRfcFunction, IRfcDataContainer).GetString("I_SESSIONID")
-        I_TRANSPRINTER = CType(iRfcFunction, IRfcDataContainer).GetString("I_TRANSPRINTER")
-        I_VARIANT = CType(iRfcFunction, IRfcDataContainer).GetString("I_VARIANT")
+        I_JOBNAME = iRfcFunction.GetString("I_JOBNAME")
+        I_REQUESTEDTYPE = iRfcFunction.GetString("I_REQUESTEDTYPE")
+        I_SESSIONID = iRfcFunction.GetString("I_SESSIONID")
+        I_TRANSPRINTER = iRfcFunction.GetString("I_TRANSPRINTER")
+        I_VARIANT = iRfcFunction.GetString("I_VARIANT")
         C_T_BIN_FILE = New RSRWBSTORETable
         E_T_MESSAGE = New BICS_PROV_T_MESSAGE
         I_T_SERVERPROPERTIES = New RRX_T_W3QUERY
@@ -380,7 +380,7 @@ Public Class BExPreCalcRFCServerImpl
                 lsem.WaitOne()
                 Try
                     BExTrace.WriteLine("Entering the semaphore ")
-                    psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES")))
+                    psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(iRfcFunction.GetTable("I_T_SERVERPROPERTIES")))
                     BExTrace.WriteLine("Exiting the semaphore ")
                 Finally
                     lsem.Release()
@@ -423,7 +423,7 @@ Public Class BExPreCalcRFCServerImpl
                 ' Or-ing keeps a visible spreadsheet visible. pVisibleState can turn visibility on
                 ' here but never off.
                 psInstances.Item(I_SESSIONID).ExcelApp.Visible = pVisibleState Or psInstances.Item(I_SESSIONID).ExcelApp.Visible
-                If psInstances.Item(I_SESSIONID).Calculate(psInstances.Item(I_SESSIONID).FileName(), RTrim(I_VARIANT), I_T_VAR.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_VAR")), lexception, lmsg) Then
+                If psInstances.Item(I_SESSIONID).Calculate(psInstances.Item(I_SESSIONID).FileName(), RTrim(I_VARIANT), I_T_VAR.ToADODataTable(iRfcFunction.GetTable("I_T_VAR")), lexception, lmsg) Then
                     ' Success
                     Dim lbytes As Byte() = psInstances.Item(I_SESSIONID).GetBytes
                     FillRSRWBSTORE(lbytes, C_T_BIN_FILE)
@@ -471,19 +471,19 @@ Public Class BExPreCalcRFCServerImpl
 
             ' Each table is cleared before filling so only the rows built here go back to the
             ' caller.
-            CType(iRfcFunction, IRfcDataContainer).GetTable("C_T_BIN_FILE").Clear()
+            iRfcFunction.GetTable("C_T_BIN_FILE").Clear()
             If (Not C_T_BIN_FILE Is Nothing) Then
                 Nco3Support.FillImportSapTable(iRfcFunction, "C_T_BIN_FILE", GetType(RSRWBSTORE), C_T_BIN_FILE)
             End If
-            CType(iRfcFunction, IRfcDataContainer).GetTable("E_T_MESSAGE").Clear()
+            iRfcFunction.GetTable("E_T_MESSAGE").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "E_T_MESSAGE", GetType(BICS_PROV_MESSAGE), E_T_MESSAGE)
-            CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES").Clear()
+            iRfcFunction.GetTable("I_T_SERVERPROPERTIES").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "I_T_SERVERPROPERTIES", GetType(RRX_S_W3QUERY), I_T_SERVERPROPERTIES)
 
-            CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_VAR").Clear()
+            iRfcFunction.GetTable("I_T_VAR").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "I_T_VAR", GetType(RRX_VAR), I_T_VAR)
 
-            CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_WORKBOOKPROPERTIES").Clear()
+            iRfcFunction.GetTable("I_T_WORKBOOKPROPERTIES").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "I_T_WORKBOOKPROPERTIES", GetType(RRX_S_W3QUERY), I_T_WORKBOOKPROPERTIES)
         Catch ex As Exception
             BExTrace.WriteLine(ex)
@@ -692,11 +692,11 @@ Public Class BExPreCalcRFCServerImpl
         Dim I_T_VAR_740 As RSR_PREC_T_VAR_740
         Dim I_T_WORKBOOKPROPERTIES As RRX_T_W3QUERY
 
-        I_JOBNAME = CType(iRfcFunction, IRfcDataContainer).GetString("I_JOBNAME")
-        I_REQUESTEDTYPE = CType(iRfcFunction, IRfcDataContainer).GetString("I_REQUESTEDTYPE")
-        I_SESSIONID = CType(iRfcFunction, IRfcDataContainer).GetString("I_SESSIONID")
-        I_TRANSPRINTER = CType(iRfcFunction, IRfcDataContainer).GetString("I_TRANSPRINTER")
-        I_TRANSVARIANT = CType(iRfcFunction, IRfcDataContainer).GetString("I_VARIANT")
+        I_JOBNAME = iRfcFunction.GetString("I_JOBNAME")
+        I_REQUESTEDTYPE = iRfcFunction.GetString("I_REQUESTEDTYPE")
+        I_SESSIONID = iRfcFunction.GetString("I_SESSIONID")
+        I_TRANSPRINTER = iRfcFunction.GetString("I_TRANSPRINTER")
+        I_TRANSVARIANT = iRfcFunction.GetString("I_VARIANT")
         C_T_BIN_FILE = New RSRWBSTORETable
         E_T_MESSAGE = New BICS_PROV_T_MESSAGE
         I_T_SERVERPROPERTIES = New RRX_T_W3QUERY
@@ -720,7 +720,7 @@ Public Class BExPreCalcRFCServerImpl
                 Try
                     BExTrace.WriteLine("Entering the semaphore ")
 
-                    psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES")))
+                    psInstances.Item(I_SESSIONID).SetConnectionTicket(I_T_SERVERPROPERTIES.ToADODataTable(iRfcFunction.GetTable("I_T_SERVERPROPERTIES")))
 
                     BExTrace.WriteLine("Exiting the semaphore ")
                 Finally
@@ -758,7 +758,7 @@ Public Class BExPreCalcRFCServerImpl
                 Dim lmsg As String = ""
                 Dim lexception As Exception = Nothing
                 psInstances.Item(I_SESSIONID).ExcelApp.Visible = pVisibleState Or psInstances.Item(I_SESSIONID).ExcelApp.Visible
-                If psInstances.Item(I_SESSIONID).Calculate(psInstances.Item(I_SESSIONID).FileName(), RTrim(I_TRANSVARIANT), I_T_VAR_740.ToADODataTable(CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_VAR")), lexception, lmsg) Then
+                If psInstances.Item(I_SESSIONID).Calculate(psInstances.Item(I_SESSIONID).FileName(), RTrim(I_TRANSVARIANT), I_T_VAR_740.ToADODataTable(iRfcFunction.GetTable("I_T_VAR")), lexception, lmsg) Then
                     ' Success
                     Dim lbytes As Byte() = psInstances.Item(I_SESSIONID).GetBytes
                     FillRSRWBSTORE(lbytes, C_T_BIN_FILE)
@@ -799,19 +799,19 @@ Public Class BExPreCalcRFCServerImpl
         End Try
         Try
             LeaveRS_PREC_PRECALULATE(I_SESSIONID, E_T_MESSAGE)
-            CType(iRfcFunction, IRfcDataContainer).GetTable("C_T_BIN_FILE").Clear()
+            iRfcFunction.GetTable("C_T_BIN_FILE").Clear()
             If (Not C_T_BIN_FILE Is Nothing) Then
                 Nco3Support.FillImportSapTable(iRfcFunction, "C_T_BIN_FILE", GetType(RSRWBSTORE), C_T_BIN_FILE)
             End If
-            CType(iRfcFunction, IRfcDataContainer).GetTable("E_T_MESSAGE").Clear()
+            iRfcFunction.GetTable("E_T_MESSAGE").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "E_T_MESSAGE", GetType(BICS_PROV_MESSAGE), E_T_MESSAGE)
-            CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_SERVERPROPERTIES").Clear()
+            iRfcFunction.GetTable("I_T_SERVERPROPERTIES").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "I_T_SERVERPROPERTIES", GetType(RRX_S_W3QUERY), I_T_SERVERPROPERTIES)
-            CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_VAR").Clear()
+            iRfcFunction.GetTable("I_T_VAR").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "I_T_VAR", GetType(RRX_X_VAR), I_T_VAR_740)
 
 
-            CType(iRfcFunction, IRfcDataContainer).GetTable("I_T_WORKBOOKPROPERTIES").Clear()
+            iRfcFunction.GetTable("I_T_WORKBOOKPROPERTIES").Clear()
             Nco3Support.FillImportSapTable(iRfcFunction, "I_T_WORKBOOKPROPERTIES", GetType(RRX_S_W3QUERY), I_T_WORKBOOKPROPERTIES)
         Catch ex As Exception
             BExTrace.WriteLine(ex)
