@@ -371,8 +371,8 @@ Public Class BExPreCalcRFCServerImpl
         Nco3Support.FillExportSapTable(iRfcFunction, "I_T_WORKBOOKPROPERTIES", GetType(RRX_S_W3QUERY), I_T_WORKBOOKPROPERTIES)
         Try
             BExTrace.WriteLine("Calculation Request " + I_SESSIONID + " received for job '" + I_JOBNAME + "'.")
-            Dim lIsTickedConnectionMode = IsTicketConnectionMode(E_T_MESSAGE)
-            If lIsTickedConnectionMode Then
+            Dim lIsTicketConnectionMode = IsTicketConnectionMode(E_T_MESSAGE)
+            If lIsTicketConnectionMode Then
                 Dim lsem As System.Threading.Semaphore
                 ' A named semaphore with count 1 is shared with every process that opens the same
                 ' name. This lets only one call at a time set a connection ticket.
@@ -392,18 +392,18 @@ Public Class BExPreCalcRFCServerImpl
             End If
             ' The workbook properties must be applied before PersistWorkbook, because it cuts the
             ' stored file to FileSize.
-            For Each lServerProperty As RRX_S_W3QUERY In I_T_WORKBOOKPROPERTIES
-                Select Case lServerProperty.NAME
+            For Each lWorkbookProperty As RRX_S_W3QUERY In I_T_WORKBOOKPROPERTIES
+                Select Case lWorkbookProperty.NAME
                     Case "FILE_EXTENSION"
-                        psInstances.Item(I_SESSIONID).Extension = lServerProperty.VALUE
+                        psInstances.Item(I_SESSIONID).Extension = lWorkbookProperty.VALUE
                     Case "FILE_SIZE"
-                        psInstances.Item(I_SESSIONID).FileSize = CInt(lServerProperty.VALUE)
+                        psInstances.Item(I_SESSIONID).FileSize = CInt(lWorkbookProperty.VALUE)
                     Case "TIMEOUT"
-                        psInstances.Item(I_SESSIONID).Timeout = CInt(lServerProperty.VALUE)
+                        psInstances.Item(I_SESSIONID).Timeout = CInt(lWorkbookProperty.VALUE)
                 End Select
             Next
             PersistWorkbook(psInstances.Item(I_SESSIONID).FileName(), C_T_BIN_FILE, psInstances.Item(I_SESSIONID).Extension, psInstances.Item(I_SESSIONID).FileSize)
-            If Not lIsTickedConnectionMode Then
+            If Not lIsTicketConnectionMode Then
                 EnsureConnection(I_SESSIONID, E_T_MESSAGE)
             End If
             ' Without a connection no workbook goes back: the table is cleared and dropped, so the
@@ -683,7 +683,7 @@ Public Class BExPreCalcRFCServerImpl
         Dim I_REQUESTEDTYPE As String
         Dim I_SESSIONID As String
         Dim I_TRANSPRINTER As String
-        Dim I_TRANSVARIANT As String
+        Dim I_VARIANT As String
         Dim C_T_BIN_FILE As RSRWBSTORETable
         Dim E_T_MESSAGE As BICS_PROV_T_MESSAGE
 
@@ -696,7 +696,7 @@ Public Class BExPreCalcRFCServerImpl
         I_REQUESTEDTYPE = iRfcFunction.GetString("I_REQUESTEDTYPE")
         I_SESSIONID = iRfcFunction.GetString("I_SESSIONID")
         I_TRANSPRINTER = iRfcFunction.GetString("I_TRANSPRINTER")
-        I_TRANSVARIANT = iRfcFunction.GetString("I_VARIANT")
+        I_VARIANT = iRfcFunction.GetString("I_VARIANT")
         C_T_BIN_FILE = New RSRWBSTORETable
         E_T_MESSAGE = New BICS_PROV_T_MESSAGE
         I_T_SERVERPROPERTIES = New RRX_T_W3QUERY
@@ -712,8 +712,8 @@ Public Class BExPreCalcRFCServerImpl
             Nco3Support.FillExportSapTable(iRfcFunction, "I_T_VAR", GetType(RRX_X_VAR), I_T_VAR_740)
             Nco3Support.FillExportSapTable(iRfcFunction, "I_T_WORKBOOKPROPERTIES", GetType(RRX_S_W3QUERY), I_T_WORKBOOKPROPERTIES)
 
-            Dim lIsTickedConnectionMode = IsTicketConnectionMode(E_T_MESSAGE)
-            If lIsTickedConnectionMode Then
+            Dim lIsTicketConnectionMode = IsTicketConnectionMode(E_T_MESSAGE)
+            If lIsTicketConnectionMode Then
                 Dim lsem As System.Threading.Semaphore
                 lsem = New System.Threading.Semaphore(1, 1, cLocker)
                 lsem.WaitOne()
@@ -731,18 +731,18 @@ Public Class BExPreCalcRFCServerImpl
             If (E_T_MESSAGE Is Nothing) Then
                 E_T_MESSAGE = New BICS_PROV_T_MESSAGE
             End If
-            For Each lServerProperty As RRX_S_W3QUERY In I_T_WORKBOOKPROPERTIES
-                Select Case lServerProperty.NAME
+            For Each lWorkbookProperty As RRX_S_W3QUERY In I_T_WORKBOOKPROPERTIES
+                Select Case lWorkbookProperty.NAME
                     Case "FILE_EXTENSION"
-                        psInstances.Item(I_SESSIONID).Extension = lServerProperty.VALUE
+                        psInstances.Item(I_SESSIONID).Extension = lWorkbookProperty.VALUE
                     Case "FILE_SIZE"
-                        psInstances.Item(I_SESSIONID).FileSize = CInt(lServerProperty.VALUE)
+                        psInstances.Item(I_SESSIONID).FileSize = CInt(lWorkbookProperty.VALUE)
                     Case "TIMEOUT"
-                        psInstances.Item(I_SESSIONID).Timeout = CInt(lServerProperty.VALUE)
+                        psInstances.Item(I_SESSIONID).Timeout = CInt(lWorkbookProperty.VALUE)
                 End Select
             Next
             PersistWorkbook(psInstances.Item(I_SESSIONID).FileName(), C_T_BIN_FILE, psInstances.Item(I_SESSIONID).Extension, psInstances.Item(I_SESSIONID).FileSize)
-            If Not lIsTickedConnectionMode Then
+            If Not lIsTicketConnectionMode Then
                 EnsureConnection(I_SESSIONID, E_T_MESSAGE)
             End If
             If Not psInstances.Item(I_SESSIONID).IsConnected() Then
@@ -758,7 +758,7 @@ Public Class BExPreCalcRFCServerImpl
                 Dim lmsg As String = ""
                 Dim lexception As Exception = Nothing
                 psInstances.Item(I_SESSIONID).ExcelApp.Visible = pVisibleState Or psInstances.Item(I_SESSIONID).ExcelApp.Visible
-                If psInstances.Item(I_SESSIONID).Calculate(psInstances.Item(I_SESSIONID).FileName(), RTrim(I_TRANSVARIANT), I_T_VAR_740.ToADODataTable(iRfcFunction.GetTable("I_T_VAR")), lexception, lmsg) Then
+                If psInstances.Item(I_SESSIONID).Calculate(psInstances.Item(I_SESSIONID).FileName(), RTrim(I_VARIANT), I_T_VAR_740.ToADODataTable(iRfcFunction.GetTable("I_T_VAR")), lexception, lmsg) Then
                     ' Success
                     Dim lbytes As Byte() = psInstances.Item(I_SESSIONID).GetBytes
                     FillRSRWBSTORE(lbytes, C_T_BIN_FILE)
