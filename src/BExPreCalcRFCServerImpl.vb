@@ -74,7 +74,6 @@ Public Class BExPreCalcRFCServerImpl
         Dim writer As New BinaryWriter(fs)
         Dim lRow As RSRWBSTORE
         Dim total_size = iFileSize
-        Dim lbytes_count = 0
         For Each lRow In I_T_BIN
             ' With a nonzero size, only that many bytes reach the file. For 5000 bytes over rows
             ' of 2886, row 1 is written whole, row 2 only its first 2114 bytes, and later rows
@@ -82,11 +81,10 @@ Public Class BExPreCalcRFCServerImpl
             If (iFileSize <> 0) Then
                 If total_size < lRow.CLUSTD.Length Then
                     For index = 0 To total_size - 1
-                        writer.Write(CByte(lRow.CLUSTD.GetValue(index)))
+                        writer.Write(lRow.CLUSTD(index))
                     Next
                 Else
                     writer.Write(lRow.CLUSTD)
-                    lbytes_count = lbytes_count + lRow.CLUSTD.Length
                 End If
                 total_size = total_size - lRow.CLUSTD.Length
             Else
@@ -253,7 +251,6 @@ Public Class BExPreCalcRFCServerImpl
         ' reports itself busy.
         If lConnectionSuccess Then
             psInUse = True
-            Dim r_message = New BICS_PROV_MESSAGE()
             StringToMessage("Connection passed", E_T_MESSAGE, "S", _
                 cPrecalc, _
                 cMSGNOGenericMessage)
