@@ -310,7 +310,7 @@ Public Class BExPreCalcRFCServerImpl
                 Dim lSession As String = psInstances.Item(0)
                 LeaveRS_PREC_PRECALULATE(lSession, lMessages)
                 For Each Msg As BICS_PROV_MESSAGE In lMessages
-                    BExTrace.WriteLine(Msg.MSGTY & "  " & Msg.MSGID & "  " & Msg.MSGNO & "  " & Msg.MSGV1 & "  " & Msg.MSGV2 & "  " & Msg.MSGV3 & "  " & Msg.MSGV4 & "  " & Msg.TEXT & Chr(13) & Chr(10))
+                    BExTrace.WriteLine(Msg.MSGTY & "  " & Msg.MSGID & "  " & Msg.MSGNO & "  " & Msg.MSGV1 & "  " & Msg.MSGV2 & "  " & Msg.MSGV3 & "  " & Msg.MSGV4 & "  " & Msg.TEXT & ControlChars.CrLf)
                 Next
             End If
         End If
@@ -573,17 +573,17 @@ Public Class BExPreCalcRFCServerImpl
         If iException.ToString() IsNot Nothing Then
             ' LF becomes CR before splitting, so a CRLF yields an empty entry, which produces no
             ' message.
-            StringToMessage(iException.ToString().Replace(Chr(10), Chr(13)).Split(Chr(13)), C_T_MESSAGE, "E", _
+            StringToMessage(iException.ToString().Replace(ControlChars.Lf, ControlChars.Cr).Split(ControlChars.Cr), C_T_MESSAGE, "E", _
                 cPrecalc, _
                 cMSGNOGenericMessage)
         End If
         If iException.Message IsNot Nothing Then
-            StringToMessage(iException.Message.Replace(Chr(10), Chr(13)).Split(Chr(13)), C_T_MESSAGE, "E", _
+            StringToMessage(iException.Message.Replace(ControlChars.Lf, ControlChars.Cr).Split(ControlChars.Cr), C_T_MESSAGE, "E", _
                 cPrecalc, _
                 cMSGNOGenericMessage)
         End If
         If iException.StackTrace IsNot Nothing Then
-            StringToMessage(iException.StackTrace.Replace(Chr(10), Chr(13)).Split(Chr(13)), C_T_MESSAGE, "E", _
+            StringToMessage(iException.StackTrace.Replace(ControlChars.Lf, ControlChars.Cr).Split(ControlChars.Cr), C_T_MESSAGE, "E", _
                 cPrecalc, _
                 cMSGNOGenericMessage)
         End If
@@ -591,7 +591,7 @@ Public Class BExPreCalcRFCServerImpl
     Private Shared Sub StringToMessage(ByVal iString As String, ByVal C_T_MESSAGE As BICS_PROV_T_MESSAGE, _
         ByVal iType As String, ByVal iId As String, ByVal iNo As String)
         ' Lines break at CR and LF is dropped, so CRLF, CR and LF endings all split the same way.
-        Dim lStringArray As String() = iString.Split(Chr(13))
+        Dim lStringArray As String() = iString.Split(ControlChars.Cr)
         For i = 0 To lStringArray.Length - 1
             Dim lLine As String = lStringArray(i).Replace(vbLf, "")
             Dim lCurrentMessage As BICS_PROV_MESSAGE
