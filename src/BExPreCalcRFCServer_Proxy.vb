@@ -18,7 +18,7 @@ Public Class Nco3Support
         ' A Nothing collection leaves the RFC table exactly as it was. The debugger-only branch
         ' does not change that outcome.
         If (cCollectionBase Is Nothing)
-            If (System.Diagnostics.Debugger.IsAttached AndAlso System.Diagnostics.Debugger.IsAttached) Then
+            If (System.Diagnostics.Debugger.IsAttached) Then
                 If (CheckForExceptionalEmptyTables(iTableName)) Then
 
                 End If
@@ -30,7 +30,7 @@ Public Class Nco3Support
         Dim iPropertyValue As Object
         Dim cSAPRecord As Object = Activator.CreateInstance(iStructureType)
         Dim cPropertyInfoArray As PropertyInfo() = iStructureType.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
-        Dim iRecordSize As Integer() = New Integer(cPropertyInfoArray.Length) {}
+        Dim iFieldIndexes As Integer() = New Integer(cPropertyInfoArray.Length) {}
         Dim iLoop As Integer
         ' Appends one empty row per element so rows can be addressed by index below. Rows are
         ' written from index 0, so the table is expected to start empty.
@@ -38,7 +38,7 @@ Public Class Nco3Support
         For iLoop = 0 To cPropertyInfoArray.Length - 1
             ' TryNameToIndex gives -1 for a property with no field of exactly the same name. Such
             ' properties are skipped. The lookup runs once per property rather than once per row.
-            iRecordSize(iLoop) = cRfcTable.Metadata.TryNameToIndex(cPropertyInfoArray(iLoop).Name)
+            iFieldIndexes(iLoop) = cRfcTable.Metadata.TryNameToIndex(cPropertyInfoArray(iLoop).Name)
         Next
         For iRow As Integer = 0 To cCollectionBase.Count - 1
             ' Each element must be an instance of iStructureType, otherwise PropertyInfo.GetValue
@@ -46,7 +46,7 @@ Public Class Nco3Support
             cSAPRecord = CType(cCollectionBase, IList).Item(iRow)
             cRfcTable.CurrentIndex = iRow
             For iLoop = 0 To cPropertyInfoArray.Length - 1
-                iIndex = iRecordSize(iLoop)
+                iIndex = iFieldIndexes(iLoop)
                 If iIndex >= 0 Then
                     iPropertyValue = cPropertyInfoArray(iLoop).GetValue(cSAPRecord, Nothing)
                     ' A Nothing property value is not written, so that field keeps the value the
@@ -129,20 +129,20 @@ Public Class Nco3Support
         Dim iIndex As Integer
         Dim cSAPRecord As Object
         Dim cPropertyInfoArray As PropertyInfo() = iStructureType.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
-        Dim iRecordSize As Integer() = New Integer(cPropertyInfoArray.Length) {}
+        Dim iFieldIndexes As Integer() = New Integer(cPropertyInfoArray.Length) {}
         Dim iLoop As Integer
 
         For iLoop = 0 To cPropertyInfoArray.Length - 1
-            iRecordSize(iLoop) = cRfcStructure.Metadata.TryNameToIndex(cPropertyInfoArray(iLoop).Name)
+            iFieldIndexes(iLoop) = cRfcStructure.Metadata.TryNameToIndex(cPropertyInfoArray(iLoop).Name)
         Next
-        cSAPRecord = DirectCast(cSAPStructure, Object)
+        cSAPRecord = cSAPStructure
         For iLoop = 0 To cPropertyInfoArray.Length - 1
-            iIndex = iRecordSize(iLoop)
+            iIndex = iFieldIndexes(iLoop)
             If iIndex >= 0 Then
                 ' The connector's value is assigned as returned. A read-only property, or a
                 ' property type that cannot take that value, makes SetValue throw
                 ' ArgumentException.
-                cPropertyInfoArray(iLoop).SetValue(cSAPRecord, DirectCast(cRfcStructure.GetValue(iIndex), Object), Nothing)
+                cPropertyInfoArray(iLoop).SetValue(cSAPRecord, cRfcStructure.GetValue(iIndex), Nothing)
 
             End If
         Next
@@ -162,7 +162,7 @@ Public Class Nco3Support
 
         Dim iIndex As Integer
         Dim cPropertyInfoArray As PropertyInfo() = iStructureType.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
-        Dim iRecordSize As Integer() = New Integer(cPropertyInfoArray.Length) {}
+        Dim iFieldIndexes As Integer() = New Integer(cPropertyInfoArray.Length) {}
         Dim iLoop As Integer
         If cCollectionBase Is Nothing Then
             If System.Diagnostics.Debugger.IsAttached Then
@@ -173,7 +173,7 @@ Public Class Nco3Support
             Exit Sub
         End If
         For iLoop = 0 To cPropertyInfoArray.Length - 1
-            iRecordSize(iLoop) = cRfcTable.Metadata.TryNameToIndex(cPropertyInfoArray(iLoop).Name)
+            iFieldIndexes(iLoop) = cRfcTable.Metadata.TryNameToIndex(cPropertyInfoArray(iLoop).Name)
         Next
         ' An empty RFC table adds nothing to the collection.
         For iRow As Integer = 0 To cRfcTable.RowCount - 1
@@ -185,9 +185,9 @@ Public Class Nco3Support
             ' record stays in the collection.
             CType(cCollectionBase, IList).Add(cSAPRecord)
             For iLoop = 0 To cPropertyInfoArray.Length - 1
-                iIndex = iRecordSize(iLoop)
+                iIndex = iFieldIndexes(iLoop)
                 If iIndex >= 0 Then
-                    cPropertyInfoArray(iLoop).SetValue(cSAPRecord, DirectCast(cRfcTable.GetValue(iIndex), Object), Nothing)
+                    cPropertyInfoArray(iLoop).SetValue(cSAPRecord, cRfcTable.GetValue(iIndex), Nothing)
                 End If
             Next
         Next
