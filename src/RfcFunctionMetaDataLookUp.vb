@@ -19,9 +19,9 @@ Public Class RfcFunctionMetaDataLookUp
 
             ' Methods without RfcServerFunctionAttribute are skipped. The attribute's Name, not
             ' the method name, is the RFC function name and the key of the Select Case below.
-            Dim i As RfcServerFunctionAttribute = CType(Attribute.GetCustomAttribute(MethodBase.GetMethodFromHandle(m.MethodHandle), GetType(RfcServerFunctionAttribute), True), RfcServerFunctionAttribute)
-            If Not i Is Nothing Then
-                Dim metaData As New RfcFunctionMetadata(i.Name)
+            Dim functionAttribute As RfcServerFunctionAttribute = CType(Attribute.GetCustomAttribute(m, GetType(RfcServerFunctionAttribute), True), RfcServerFunctionAttribute)
+            If Not functionAttribute Is Nothing Then
+                Dim metaData As New RfcFunctionMetadata(functionAttribute.Name)
                 Dim tableMetaData As RfcTableMetadata
                 Dim structureMetaData As RfcStructureMetadata
                 ' A name not listed here is still registered at the end, but with no parameters at
