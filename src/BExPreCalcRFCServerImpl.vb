@@ -638,9 +638,9 @@ Public Class BExPreCalcRFCServerImpl
             If (rk IsNot Nothing) Then
                 lSapinstallationfolder = CStr(rk.GetValue("SAPDestDir", ""))
                 If lSapinstallationfolder <> "" Then
-                    Dim lfunktionlabFilePath As String = lSapinstallationfolder + "\SapGui\sapfront.dll"
-                    If System.IO.File.Exists(lfunktionlabFilePath) Then
-                        Dim info = System.Diagnostics.FileVersionInfo.GetVersionInfo(lfunktionlabFilePath)
+                    Dim lSapFrontFilePath As String = lSapinstallationfolder + "\SapGui\sapfront.dll"
+                    If System.IO.File.Exists(lSapFrontFilePath) Then
+                        Dim info = System.Diagnostics.FileVersionInfo.GetVersionInfo(lSapFrontFilePath)
                         psSapGuiVersion = info.ProductMajorPart
                     End If
                 End If
